@@ -106,7 +106,7 @@ Public Class DataRoutines
         If EntrySkad = "" Then
             EndPos = InStr(1, StrToSearch, ChrW(34), 1)
         Else
-            AA = InStr(StrToSearch, EntrySkad, 1)
+            AA = InStr(StrToSearch, EntrySkad, CompareMethod.Text)
             If (AA = 0) Then Return ""
             StartPos = InStr(AA + EntrySkad.Length, StrToSearch, ChrW(34), 1)
             EndPos = InStr(StartPos + 1, StrToSearch, ChrW(34), 1)
@@ -511,7 +511,7 @@ Public Class DataRoutines
     ''' an exception.
     ''' </summary>
     Public Function WordsCount(ByVal value As String) As Integer
-        Dim pattern As String = "(((^s*)*S+s+)|(S+))"
+        Dim pattern As String = "(((^\s*)*\S+\s+)|(\S+))"
 
         Return Regex.Matches(value, pattern).Count
     End Function

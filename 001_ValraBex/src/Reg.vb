@@ -220,7 +220,7 @@ Public Class Reg
         Catch e As Exception
             ' ThrowError only decides whether Message is called; the exception is never rethrown.
             If ThrowError Then
-                Message(Messkeys.FileManager, 146, e.Message, 0, MsgBoxStyle.Critical, SoftName)
+                SoftFunctions.Message(Messkeys.FileManager, 146, e.Message, 0, MsgBoxStyle.Critical, SoftName)
             End If
             DeleteValue = True
         End Try
