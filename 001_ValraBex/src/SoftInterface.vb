@@ -255,9 +255,9 @@ Public Class SoftInterface
                 NewX = PozXOffset
                 NewY = PozYOffset
             End If
-            'slightly odd setup,, does the move for some reason, then resets POZStyle.... because that reset it to hide
+            'does the move, then sets POZStyle again without moving
             SetWindowPos(MyForm.Handle.ToInt32, POZStyle, NewX, NewY, 0, 0, SWP_NOSIZE Or SWP_SHOWWINDOW)
-            SetWindowPos(MyForm.Handle.ToInt32, POZStyle, 0, 0, 0, 0, SWP_NOSIZE Or SWP_SHOWWINDOW)
+            SetWindowPos(MyForm.Handle.ToInt32, POZStyle, 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE Or SWP_SHOWWINDOW)
         Else
             MyForm.BringToFront()
             ' NOMOVE and NOSIZE limit this call to changing the z-order and showing the window.
