@@ -116,6 +116,19 @@ static int find_section(Lines *l, const char *section)
     return -1;
 }
 
+/* Index of the line that opens [section], added at the end when it is missing. */
+static int open_section(Lines *l, const char *section)
+{
+    int s = find_section(l, section);
+    if (s < 0) {
+        char *header;
+        asprintf(&header, "[%s]", section);
+        add_line(l, s = l->n, header);
+        free(header);
+    }
+    return s;
+}
+
 /* Index of the first line after the section that opens at start. */
 static int section_end(Lines *l, int start)
 {
@@ -194,12 +207,7 @@ int WritePrivateProfileStringA(const char *app, const char *key, const char *tex
     if (!app || !key || !text)
         return 1; /* the flush call: every write goes to the file at once */
     load(file, &l);
-    if ((s = find_section(&l, app)) < 0) {
-        char *header;
-        asprintf(&header, "[%s]", app);
-        add_line(&l, s = l.n, header);
-        free(header);
-    }
+    s = open_section(&l, app);
     asprintf(&entry, "%s=%s", key, text);
     if ((k = find_key(&l, s, key)) >= 0) {
         free(l.line[k]);
@@ -260,12 +268,7 @@ unsigned WritePrivateProfileSection(const char *app, const char *entries, const 
     char *copy, *entry, *rest;
     int s, end, ok;
     load(file, &l);
-    if ((s = find_section(&l, app)) < 0) {
-        char *header;
-        asprintf(&header, "[%s]", app);
-        add_line(&l, s = l.n, header);
-        free(header);
-    }
+    s = open_section(&l, app);
     for (end = section_end(&l, s); end > s + 1; end--)
         remove_line(&l, end - 1);
     rest = copy = strdup(entries ? entries : "");
