@@ -424,10 +424,9 @@ Public Class DataRoutines
 
     Public Shared Function IsDateValid(ByVal dateStr As String) As Boolean
         On Error Resume Next
-        ' Empty input returns False before CDate is tried.
+        ' Empty input returns False before IsDate is tried.
         If dateStr = vbNullString Or dateStr = "" Then Return False
-        Dim dateTm As DateTime = CDate(dateStr)
-        Return IsDate(dateTm)
+        Return IsDate(dateStr)
     End Function
 
     ''' <summary>

@@ -194,28 +194,26 @@ Public Class Reg
         Try
 
 
-            If UsePreset Then theKeyName = "SOFTWARE\Ixvonix Software\" + SoftName + "\" + KeyName + "\" + ValueName Else theKeyName = KeyName + "\" + ValueName
+            If UsePreset Then theKeyName = "SOFTWARE\Ixvonix Software\" + SoftName + "\" + KeyName Else theKeyName = KeyName
 
 
             Select Case m_RootKey
                 Case RegistryHive.ClassesRoot
-                    Registry.ClassesRoot.DeleteValue(theKeyName)
+                    Registry.ClassesRoot.OpenSubKey(theKeyName, True).DeleteValue(ValueName)
                 Case RegistryHive.CurrentConfig
-                    Registry.CurrentConfig.DeleteValue(theKeyName)
+                    Registry.CurrentConfig.OpenSubKey(theKeyName, True).DeleteValue(ValueName)
                 Case RegistryHive.CurrentUser
-                    ' These two hives open KeyName as given and delete ValueName from it, so
-                    ' theKeyName is not used in these branches.
-                    Key = Registry.CurrentUser.OpenSubKey(KeyName, RegistryKeyPermissionCheck.ReadWriteSubTree, System.Security.AccessControl.RegistryRights.SetValue)
+                    Key = Registry.CurrentUser.OpenSubKey(theKeyName, RegistryKeyPermissionCheck.ReadWriteSubTree, System.Security.AccessControl.RegistryRights.SetValue)
                     Key.DeleteValue(ValueName)
                     Key.Close()
                 Case RegistryHive.DynData
-                    Registry.PerformanceData.DeleteValue(theKeyName)
+                    Registry.PerformanceData.OpenSubKey(theKeyName, True).DeleteValue(ValueName)
                 Case RegistryHive.LocalMachine
-                    Skey = Registry.LocalMachine.OpenSubKey(KeyName, RegistryKeyPermissionCheck.ReadWriteSubTree, System.Security.AccessControl.RegistryRights.SetValue)
+                    Skey = Registry.LocalMachine.OpenSubKey(theKeyName, RegistryKeyPermissionCheck.ReadWriteSubTree, System.Security.AccessControl.RegistryRights.SetValue)
                     Skey.DeleteValue(ValueName)
                     Skey.Close()
                 Case RegistryHive.Users
-                    Registry.Users.DeleteValue(theKeyName)
+                    Registry.Users.OpenSubKey(theKeyName, True).DeleteValue(ValueName)
             End Select
         Catch e As Exception
             ' ThrowError only decides whether Message is called; the exception is never rethrown.

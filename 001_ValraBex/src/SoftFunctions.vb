@@ -127,9 +127,9 @@ Public Class SoftFunctions
         Dim lab As New Label
         lab.Font = Options.SoftFont
         Dim gr As Graphics = lab.CreateGraphics
-        Dim rozm1 As SizeF = gr.MeasureString(Kom, lab.Font)
-		Dim rozm2 As SizeF = gr.MeasureString(Kom2, lab.Font)
-		Dim rozm3 As SizeF = gr.MeasureString(Kom3, lab.Font)
+        Dim rozm1 As SizeF = gr.MeasureString(MyMessSetup.Kom1, lab.Font)
+		Dim rozm2 As SizeF = gr.MeasureString(MyMessSetup.Kom2, lab.Font)
+		Dim rozm3 As SizeF = gr.MeasureString(MyMessSetup.Kom3, lab.Font)
 		Dim MaxVal As Integer
 		MaxVal = CInt(Math.Max(rozm1.Width, rozm2.Width))
 		MaxVal = CInt(Math.Max(MaxVal, rozm3.Width))
