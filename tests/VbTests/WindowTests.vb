@@ -48,6 +48,12 @@ Public Class WindowTests
                 SoftInterface.WindowPositions(form, True, True)
                 Assert.True(WaitFor(Function() form.Bounds = New Rectangle(20, 10, 610, 420)), form.Bounds.ToString())
             End Using
+            Reg.SetValue(True, "Windows\Editor", "Height", 50, RegistryValueKind.DWord)
+            Using form As New Form With {.Name = "Editor", .StartPosition = FormStartPosition.Manual}
+                form.Show()
+                SoftInterface.WindowPositions(form, True, True)
+                Assert.True(WaitFor(Function() form.Bounds = New Rectangle(20, 10, 610, 400)), form.Bounds.ToString())
+            End Using
         Finally
             Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\Ixvonix Software\" & Helper.SoftName, False)
         End Try
