@@ -230,9 +230,9 @@ unsigned GetPrivateProfileSection(const char *app, char *out, unsigned size, con
     Lines l;
     unsigned used = 0;
     int s, truncated = 0;
-    load(file, &l);
     if (size < 2)
         return 0;
+    load(file, &l);
     if ((s = find_section(&l, app)) >= 0)
         for (int i = s + 1; i < section_end(&l, s) && !truncated; i++) {
             const char *t, *eq = strchr(l.line[i], '=');
