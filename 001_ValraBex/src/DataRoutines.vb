@@ -36,7 +36,7 @@ Public Class DataRoutines
         StrToSearch = SqueezeWhiteSpaces(StrToSearch)
         StartPos = InStr(StrToSearch, ParseEntry, CompareMethod.Text)
         If StartPos = 0 Then Return ""
-        EndPos = InStr(StartPos, StrToSearch, EndEntry, CompareMethod.Text)
+        EndPos = InStr(StartPos + ParseEntry.Length, StrToSearch, EndEntry, CompareMethod.Text)
         If EndPos = 0 Then Return ""
         ' The length spans from the start of ParseEntry to the end of EndEntry. For example, "a
         ' [x] b" with "[" and "]" gives 5-3+1=3 characters, "[x]".
@@ -197,8 +197,8 @@ Public Class DataRoutines
         End Select
         Tempstring = LCase(Left(SplitArray(2), 1))
         Select Case Tempstring
-            Case "m" : sD_Part3 = Right(oldSplitArray(2), 2) : If Integer.Parse(sD_Part3) = 0 Then sD_Part3 = Right(oldSplitArray(2), 1)
-            Case "d" : sD_Part3 = Right(oldSplitArray(2), 2) : If Integer.Parse(sD_Part3) = 0 Then sD_Part3 = Right(oldSplitArray(2), 1)
+            Case "m" : sD_Part3 = Left(oldSplitArray(2), 2) : If Integer.Parse(sD_Part3) = 0 Then sD_Part3 = Left(oldSplitArray(2), 1)
+            Case "d" : sD_Part3 = Left(oldSplitArray(2), 2) : If Integer.Parse(sD_Part3) = 0 Then sD_Part3 = Left(oldSplitArray(2), 1)
             Case "y" : sD_Part3 = Left(oldSplitArray(2), 4) : If Integer.Parse(sD_Part3) = 0 Then sD_Part3 = Right(oldSplitArray(2), 2)
         End Select
         DataStulebi = sD_Part1 & pCharDateSeparator & sD_Part2 & pCharDateSeparator & sD_Part3

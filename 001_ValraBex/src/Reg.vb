@@ -153,7 +153,7 @@ Public Class Reg
             Case RegistryHive.Users
                 Newkey = Registry.Users.CreateSubKey(KeyName)
         End Select
-        If Not Newkey.Name Is Nothing Then CreateKey = True
+        If Not Newkey Is Nothing Then CreateKey = True
 
 
     End Function

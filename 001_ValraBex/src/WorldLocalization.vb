@@ -25,7 +25,7 @@ Public Class WorldLocalization
     Sub New()
         Countries = New String() {"Afghanistan", "Albania", "Algeria", "Andorra", "Angola", "Antigua", "Argentina", _
         "Armenia", "Australia", "Austria", "Azerbaijan", "Bahamas", "Bahrain", "Bangladesh", "Barbados", "Belarus", _
-        "Belgium", "Belize", "Benin", "Bhutan", "Bolivia", "Bosnia Herzegovina", "Botswana", "BrazilBrunei", "Bulgaria", _
+        "Belgium", "Belize", "Benin", "Bhutan", "Bolivia", "Bosnia Herzegovina", "Botswana", "Brazil", "Brunei", "Bulgaria", _
         "Burkina", "Burundi", "Cambodia", "Cameroon", "Canada", "Cape Verde", "Central African Rep", "Chad", "Chile", _
         "China", "Colombia", "Comoros", "Congo", "Congo Democratic Rep", "Costa Rica", "Croatia", "Cuba", "Cyprus", _
         "Czech Republic", "Denmark", "Djibouti", "Dominica", "Dominican Republic", "East Timor", "Ecuador", "Egypt", _
@@ -171,7 +171,7 @@ Public Class WorldLocalization
             ' helpers.
             If InStr(ShortDate, "/") = 0 Then
                 strPattern = System.Text.RegularExpressions.Regex.Replace( _
-                strPattern, Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator, "/")
+                strPattern, System.Text.RegularExpressions.Regex.Escape(Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator), "/")
             End If
             ' Each field is collapsed to one placeholder letter so it can be swapped for its
             ' padded value whatever its original width.
@@ -188,7 +188,7 @@ Public Class WorldLocalization
             ShortDate = Replace(ShortDate, "y", strYear)
         ElseIf InStr(ShortDate, "/") = 0 Then
             ShortDate = System.Text.RegularExpressions.Regex.Replace( _
-                ShortDate, System.Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator, "/")
+                ShortDate, System.Text.RegularExpressions.Regex.Escape(System.Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator), "/")
         End If
         UpdateDateZeros = ShortDate
     End Function
@@ -200,12 +200,12 @@ Public Class WorldLocalization
         On Error Resume Next
         If InStr(FirstPattern, "/") = 0 Then
             FirstPattern = System.Text.RegularExpressions.Regex.Replace( _
-            FirstPattern, Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator, "/")
+            FirstPattern, System.Text.RegularExpressions.Regex.Escape(Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator), "/")
         End If
 
         If InStr(SecondPattern, "/") = 0 Then
             SecondPattern = System.Text.RegularExpressions.Regex.Replace( _
-            SecondPattern, Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator, "/")
+            SecondPattern, System.Text.RegularExpressions.Regex.Escape(Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.DateSeparator), "/")
         End If
 
         FirstPattern = System.Text.RegularExpressions.Regex.Replace( _

@@ -41,6 +41,7 @@ Public Class CultureTests
         Assert.Equal("France", WorldLocalization.GetCurrentCountry(New CultureInfo("fr-FR")))
         Assert.Null(WorldLocalization.GetCurrentCountryFormat("Atlantis"))
         Assert.Contains("Zimbabwe", New WorldLocalization().Countries)
+        Assert.Contains("Brunei", New WorldLocalization().Countries)
     End Sub
 
     <Fact>
@@ -53,5 +54,8 @@ Public Class CultureTests
         Assert.False(DataRoutines.IsDateValid("12/31/2021"))
         Assert.False(DataRoutines.IsDateValid(""))
         Assert.True(DataRoutines.IsDateValid(New Date(2021, 12, 31)))
+
+        WorldLocalization.SetGlobalization("Japan")
+        Assert.Equal("2021/05/12", DataRoutines.FindDateInString("id2021/05/12x"))
     End Sub
 End Class

@@ -5,6 +5,7 @@ Public Class DataRoutinesTests
         Assert.Equal("cd", DataRoutines.StrBetweenPositions("ab""cd""ef", 3, 7))
         Assert.Equal("val", DataRoutines.BetweenChars("key=""val"";rest", "key=", ";"))
         Assert.Equal("[x]", DataRoutines.BetweenCharsIncluded("a  [x]   b", "[", "]"))
+        Assert.Equal("|hi|", DataRoutines.BetweenCharsIncluded("say |hi| now", "|", "|"))
         Assert.Equal("val", DataRoutines.BetweenCharsAsFound("key=val;", "key=", ";"))
         Assert.Equal("a b", DataRoutines.SqueezeWhiteSpaces("  a " & vbTab & vbCrLf & " b "))
         Assert.Equal("", DataRoutines.BetweenChars("no marker here", "key=", ";"))

@@ -14,6 +14,11 @@ Public Class DateStringsTests
             Assert.Equal("12/25/2023", WorldLocalization.UpdateDateZeros("12/25/2023"))
             Assert.True(WorldLocalization.CompareShortDatePatterns("dd/MM/yyyy", "d/M/yy"))
             Assert.False(WorldLocalization.CompareShortDatePatterns("M/d/yyyy", "dd/MM/yyyy"))
+
+            ' A "." separator is text, not a pattern that matches every character.
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+            Assert.Equal("05/03/2024", WorldLocalization.UpdateDateZeros(New Date(2024, 3, 5)))
+            Assert.True(WorldLocalization.CompareShortDatePatterns("dd.MM.yyyy", "d/M/yy"))
         Finally
             Thread.CurrentThread.CurrentCulture = saved
         End Try

@@ -27,6 +27,9 @@ Public Class RegistryTests
             Reg.DeleteKey(True, "Created")
             Assert.False(Reg.KeyExists(True, "Created", Reg.ERegRoot.eRegRoot_HKeyCurrentUser))
             Assert.Equal("HKEY_CURRENT_USER", Reg.GetRegistryPath(Reg.ERegRoot.eRegRoot_HKeyCurrentUser))
+
+            Reg.RootKey = CType(0, Reg.ERegRoot)
+            Assert.False(Reg.CreateKey(True, "NoHive"))
         Finally
             Registry.CurrentUser.DeleteSubKeyTree(preset, False)
         End Try
