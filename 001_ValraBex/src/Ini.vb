@@ -9,11 +9,11 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class Ini
 
-	<DllImport("kernel32.dll", CharSet:=CharSet.Auto)> _
+	<DllImport("kernel32.dll", CharSet:=CharSet.Unicode)> _
 	Private Shared Function GetPrivateProfileSection(ByVal lpAppName As String, <[In](), Out()> ByVal lpReturnedString() As Char, ByVal nSize As UInt32, ByVal lpFileName As String) As UInt32
 	End Function
 
-	<DllImport("kernel32.dll", CharSet:=CharSet.Auto)> _
+	<DllImport("kernel32.dll", CharSet:=CharSet.Unicode)> _
 	Private Shared Function WritePrivateProfileSection(ByVal lpAppName As String, <[In](), Out()> ByVal lpString As String, ByVal lpFileName As String) As UInt32
 	End Function
 

@@ -3,7 +3,8 @@
  * Only the entries that Ini.vb and SoftInterface.GetCaption call, over real INI text files:
  * sections and keys match without regard to case, values come back trimmed, a write creates the
  * file and the section, and a backslash in a path is a folder separator.
- * Mono hands every string over as UTF-8; counts returned for strings are in characters.
+ * The INI files are UTF-8. Mono hands a VB Declare's strings over as UTF-8, so those entries count
+ * characters; the section entries are Unicode DllImports, bound as ...W, in UTF-16 units.
  */
 #define _GNU_SOURCE
 #include <ctype.h>
@@ -11,6 +12,8 @@
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
+
+typedef unsigned short WCHAR;
 
 typedef struct {
     char **line;
@@ -78,6 +81,61 @@ static void release(Lines *l)
     while (l->n > 0)
         remove_line(l, l->n - 1);
     free(l->line);
+}
+
+/* A new UTF-8 copy of the UTF-16 text s, or NULL for NULL. */
+static char *to_utf8(const WCHAR *s)
+{
+    size_t n = 0;
+    char *out, *o;
+    if (!s)
+        return NULL;
+    while (s[n])
+        n++;
+    o = out = malloc(3 * n + 1);
+    for (; *s; s++) {
+        unsigned c = *s;
+        int more;
+        if (c >= 0xD800 && c < 0xDC00 && s[1] >= 0xDC00 && s[1] < 0xE000)
+            c = 0x10000 + ((c - 0xD800) << 10) + (*++s - 0xDC00);
+        if (c < 0x80) {
+            *o++ = c;
+            continue;
+        }
+        more = c < 0x800 ? 1 : c < 0x10000 ? 2 : 3;
+        *o++ = (char)(0xFF << (7 - more) | c >> 6 * more);
+        while (more--)
+            *o++ = 0x80 | (c >> 6 * more & 0x3F);
+    }
+    *o = 0;
+    return out;
+}
+
+/* The UTF-16 length of the UTF-8 text; with out, the text is also written there, unterminated. */
+static size_t to_utf16(const char *text, WCHAR *out)
+{
+    const unsigned char *s = (const unsigned char *)text;
+    size_t n = 0;
+    while (*s) {
+        unsigned c = *s++;
+        int more = c >= 0xF0 ? 3 : c >= 0xE0 ? 2 : c >= 0xC0 ? 1 : 0;
+        if (more)
+            c &= 0x3F >> more;
+        while (more-- && (*s & 0xC0) == 0x80)
+            c = c << 6 | (*s++ & 0x3F);
+        if (c >= 0x10000) {
+            if (out) {
+                out[n] = 0xD800 + ((c - 0x10000) >> 10);
+                out[n + 1] = 0xDC00 + ((c - 0x10000) & 0x3FF);
+            }
+            n += 2;
+        } else {
+            if (out)
+                out[n] = c;
+            n++;
+        }
+    }
+    return n;
 }
 
 /* Trims s to [*start, *start + return value). */
@@ -186,7 +244,14 @@ static int copy_out(char *out, int size, const char *text)
 int GetPrivateProfileStringW(const char *app, const char *key, const char *def, char *out, int size, const char *file)
 {
     char *value = lookup(app, key, file);
-    int n = copy_out(out, size, value ? value : def ? def : "");
+    size_t len = value ? strlen(value) : 0;
+    int n;
+    /* A value enclosed in single or double quotation marks comes back without them. */
+    if (len >= 2 && (*value == '"' || *value == '\'') && value[len - 1] == *value) {
+        value[len - 1] = 0;
+        memmove(value, value + 1, len - 1);
+    }
+    n = copy_out(out, size, value ? value : def ? def : "");
     free(value);
     return n;
 }
@@ -225,34 +290,42 @@ int WritePrivateProfileStringA(const char *app, const char *key, const char *tex
 }
 
 /* Copies the section's "key=value" entries, each ending in NUL, and one more NUL at the end. */
-unsigned GetPrivateProfileSection(const char *app, char *out, unsigned size, const char *file)
+unsigned GetPrivateProfileSectionW(const WCHAR *wapp, WCHAR *out, unsigned size, const WCHAR *wfile)
 {
     Lines l;
     unsigned used = 0;
     int s, truncated = 0;
+    char *app, *file;
     if (size < 2)
         return 0;
+    app = to_utf8(wapp);
+    file = to_utf8(wfile);
     load(file, &l);
     if ((s = find_section(&l, app)) >= 0)
         for (int i = s + 1; i < section_end(&l, s) && !truncated; i++) {
             const char *t, *eq = strchr(l.line[i], '=');
-            size_t len = trimmed(l.line[i], strlen(l.line[i]), &t);
+            char *entry;
+            size_t len = trimmed(l.line[i], strlen(l.line[i]), &t), n;
             if (len == 0 || *t == ';')
                 continue;
             if (eq) {
                 const char *v;
                 size_t vlen = trimmed(eq + 1, strlen(eq + 1), &v);
                 len = trimmed(t, eq - t, &t);
-                truncated = used + len + vlen + 3 > size;
-                if (!truncated)
-                    used += sprintf(out + used, "%.*s=%.*s", (int)len, t, (int)vlen, v) + 1;
-            } else if (!(truncated = used + len + 2 > size)) {
-                memcpy(out + used, t, len);
-                out[used + len] = 0;
-                used += len + 1;
+                asprintf(&entry, "%.*s=%.*s", (int)len, t, (int)vlen, v);
+            } else
+                entry = strndup(t, len);
+            n = to_utf16(entry, NULL);
+            if (!(truncated = used + n + 2 > size)) {
+                to_utf16(entry, out + used);
+                out[used + n] = 0;
+                used += n + 1;
             }
+            free(entry);
         }
     release(&l);
+    free(app);
+    free(file);
     out[used] = 0;
     if (truncated) {
         out[size - 2] = out[size - 1] = 0;
@@ -262,9 +335,10 @@ unsigned GetPrivateProfileSection(const char *app, char *out, unsigned size, con
 }
 
 /* Replaces the section's entries with the given ones, separated by line breaks. */
-unsigned WritePrivateProfileSection(const char *app, const char *entries, const char *file)
+unsigned WritePrivateProfileSectionW(const WCHAR *wapp, const WCHAR *wentries, const WCHAR *wfile)
 {
     Lines l;
+    char *app = to_utf8(wapp), *entries = to_utf8(wentries), *file = to_utf8(wfile);
     char *copy, *entry, *rest;
     int s, end, ok;
     load(file, &l);
@@ -278,5 +352,8 @@ unsigned WritePrivateProfileSection(const char *app, const char *entries, const 
     free(copy);
     ok = save(file, &l);
     release(&l);
+    free(app);
+    free(entries);
+    free(file);
     return ok;
 }

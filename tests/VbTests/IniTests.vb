@@ -16,8 +16,8 @@ Public Class IniTests
             Ini.WriteINISectionCustom("List", {"a=1", "b=2"})
             Assert.Equal({"a=1", "b=2"}, Ini.GetINISectionCustom("List"))
             Assert.Equal({"1", "2"}, Ini.GetINISection("List"))
-            Ini.WriteINISectionCustom("List", {"c=3"})
-            Assert.Equal({"c=3"}, Ini.GetINISectionCustom("List"))
+            Ini.WriteINISectionCustom("List", {"c=Zażółć gęślą jaźń"})
+            Assert.Equal({"c=Zażółć gęślą jaźń"}, Ini.GetINISectionCustom("List"))
             Assert.Equal("Alice", Ini.GetStrValue("Main", "Name"))
         Finally
             File.Delete(iniFile)
@@ -27,11 +27,12 @@ Public Class IniTests
     <Fact>
     Public Sub MissingKeysAndSectionsReadAsEmpty()
         Dim iniFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".ini")
-        File.WriteAllText(iniFile, "[Main]" & vbCrLf & "  Name =  Bob  " & vbCrLf & "Count=-1" & vbCrLf)
+        File.WriteAllText(iniFile, "[Main]" & vbCrLf & "  Name =  Bob  " & vbCrLf & "Count=-1" & vbCrLf & "Quoted=""  spaced  """ & vbCrLf)
         Try
             Ini.InitCustom(iniFile)
             Assert.Equal("Bob", Ini.GetStrValue("Main", "Name"))
             Assert.Equal("", Ini.GetStrValue("Main", "Missing"))
+            Assert.Equal("  spaced  ", Ini.GetStrValue("Main", "Quoted"))
             Assert.Equal(0, Ini.GetNumVal("Main", "Missing"))
             Assert.Equal(0, Ini.GetNumVal("Main", "Count"))
             Assert.Null(Ini.GetINISectionCustom("Other"))
