@@ -16,7 +16,7 @@ Module Program
     Sub Main()
         DB.DataDir = Path.Combine(Path.GetTempPath(), "IxraVikExample")
         Directory.CreateDirectory(DB.DataDir)
-        File.Delete(Path.Combine(DB.DataDir, "albums.sdf"))
+        SqliteConnection.CreateFile(Path.Combine(DB.DataDir, "albums.sdf"))
         Console.WriteLine("OpenMyConnection: " & DB.DBFunc.OpenMyConnection("Data Source=|DataDirectory|\albums.sdf"))
         Execute("CREATE TABLE [Albums] ([Title] NVARCHAR(100), [Artist] NVARCHAR(100), [Year] INT)")
         Execute("INSERT INTO [Albums] ([Title]) VALUES ('First'), ('Second')")

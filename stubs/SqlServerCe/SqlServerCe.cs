@@ -2,7 +2,7 @@
 // It holds only what IxraVik's DB.vb calls and hands the work on to SQLite through
 // Mono.Data.Sqlite. The connection string's Data Source names the database file, with
 // |DataDirectory| taken from AppDomain's "DataDirectory" and backslashes as folder separators.
-// A database file that is missing is created on Open; an Open that fails throws.
+// Like SQL Server Compact, Open refuses a database file that is missing; an Open that fails throws.
 namespace System.Data.SqlServerCe
 {
     using System.Collections.Generic;
@@ -26,7 +26,7 @@ namespace System.Data.SqlServerCe
             string file = Convert.ToString(settings["Data Source"])
                 .Replace("|DataDirectory|", Convert.ToString(AppDomain.CurrentDomain.GetData("DataDirectory")) + "\\")
                 .Replace('\\', '/');
-            Sqlite.ConnectionString = new SqliteConnectionStringBuilder { DataSource = file }.ConnectionString;
+            Sqlite.ConnectionString = new SqliteConnectionStringBuilder { DataSource = file, FailIfMissing = true }.ConnectionString;
             Sqlite.Open();
         }
 

@@ -11,6 +11,7 @@ Public Class DatabaseTests
     Public Sub New()
         Directory.CreateDirectory(Folder)
         DB.DataDir = Folder
+        SqliteConnection.CreateFile(Path.Combine(Folder, "songs.sdf"))
         Assert.Equal("ok", DB.DBFunc.OpenMyConnection("Data Source=|DataDirectory|\songs.sdf"))
         Execute("CREATE TABLE [Songs] ([Title] NVARCHAR(100), [Artist] NVARCHAR(100), [Note] NVARCHAR(100), [Played] DATETIME, [Liked] BIT, [Rating] SMALLINT, [Stars] TINYINT, [Plays] INT, [Price] MONEY, [Seconds] BIGINT, [Thumb] VARBINARY(100), [Cover] IMAGE)")
         Execute("INSERT INTO [Songs] ([Title], [Artist]) VALUES ('Rock''n''Roll', 'A'), ('Blues', 'A'), ('Blues', 'B')")
@@ -46,7 +47,8 @@ Public Class DatabaseTests
         Assert.Equal(ConnectionState.Open, DB.DBFunc.MyConnection.State)
         DB.DBFunc.CloseMyConnection()
         Assert.Equal(ConnectionState.Closed, DB.DBFunc.MyConnection.State)
-        Assert.Equal("notopen", DB.DBFunc.OpenMyConnection("Data Source=" & Path.Combine(Folder, "missing", "songs.sdf")))
+        Assert.Equal("notopen", DB.DBFunc.OpenMyConnection("Data Source=|DataDirectory|\nofile.sdf"))
+        Assert.False(File.Exists(Path.Combine(Folder, "nofile.sdf")))
     End Sub
 
     <Fact>
