@@ -319,8 +319,8 @@ Public Class DataRoutines
     End Function
 
     ''' <summary>
-    ''' With an empty input the result is a one-element array {0}. A new slot is added only when the
-    ''' piece right after the current one is non-empty.
+    ''' With an empty input the result is a one-element array {0}. A new slot is added only when a
+    ''' later piece is non-empty, so empty pieces between delimiters are skipped.
     ''' </summary>
     Public Shared Function ConvertStringToByteArray(ByVal Numery As String, ByVal Delimiter As String) As Byte()
         On Error Resume Next
@@ -334,16 +334,15 @@ Public Class DataRoutines
         For a = 0 To SplitArray.Length - 1
             If SplitArray(a) > "" Then
                 b(j) = SplitArray(a)
-                DataStringa = SplitArray(a + 1)
+                DataStringa = String.Join("", SplitArray, a + 1, SplitArray.Length - a - 1)
                 If DataStringa IsNot Nothing Then
                     If DataStringa > "" Then
                         j = j + 1
                         ReDim Preserve b(j)
                     End If
                 End If
-                ' Reset before the next pass. When the lookahead past the last piece fails,
-                ' DataStringa then reads Nothing instead of the previous piece, so no extra slot
-                ' is added.
+                ' Reset before the next pass. After the last piece the rest is empty, so no extra
+                ' slot is added.
                 DataStringa = Nothing
             End If
         Next
@@ -351,26 +350,26 @@ Public Class DataRoutines
     End Function
     ''' <summary>
     ''' This reads the output of Convert2DimmByteArrayToNumbersString. For example, "1,2,:3,4,:"
-    ''' split on ":" becomes {{1,2},{3,4}}. Numbers inside a row are always split on a comma.
+    ''' split on ":" becomes {{1,2},{3,4}}. Numbers inside a row are split on NumbersDelimiter.
     ''' </summary>
     Public Shared Function ConvertStringTo2DimByteArray(ByVal Numery As String, ByVal NumbersDelimiter As String, ByVal PicksDelimiter As String) As Byte(,)
         On Error Resume Next
         Dim maxatrybutow, j As Integer
         Dim SplitArray() As String
         Dim b(,) As Byte
-        ' These trims remove the trailing ":" and the commas that the 2D writer leaves at row
+        ' These trims remove the trailing ":" and the delimiters that the 2D writer leaves at row
         ' ends. Without them, Split would yield an extra empty row.
-        Numery = Replace(Numery, ",,", ",")
-        If (Numery.StartsWith(",")) Then Numery = Numery.TrimStart(",")
-        If (Numery.EndsWith(",")) Then Numery = Numery.TrimEnd(",")
+        Numery = Replace(Numery, NumbersDelimiter & NumbersDelimiter, NumbersDelimiter)
+        If (Numery.StartsWith(NumbersDelimiter)) Then Numery = Numery.TrimStart(NumbersDelimiter.ToCharArray)
+        If (Numery.EndsWith(NumbersDelimiter)) Then Numery = Numery.TrimEnd(NumbersDelimiter.ToCharArray)
         If (Numery.EndsWith(":")) Then Numery = Numery.TrimEnd(":")
-        If (Numery.EndsWith(",")) Then Numery = Numery.TrimEnd(",")
+        If (Numery.EndsWith(NumbersDelimiter)) Then Numery = Numery.TrimEnd(NumbersDelimiter.ToCharArray)
         SplitArray = Split(Numery, PicksDelimiter, , CompareMethod.Text)
         maxatrybutow = 0
         For I As Integer = 0 To SplitArray.Length - 1
-            If SplitArray(I).StartsWith(",") Then SplitArray(I) = SplitArray(I).TrimStart(",")
-            If SplitArray(I).EndsWith(",") Then SplitArray(I) = SplitArray(I).TrimEnd(",")
-            Dim patt As String() = Split(SplitArray(I), ",")
+            If SplitArray(I).StartsWith(NumbersDelimiter) Then SplitArray(I) = SplitArray(I).TrimStart(NumbersDelimiter.ToCharArray)
+            If SplitArray(I).EndsWith(NumbersDelimiter) Then SplitArray(I) = SplitArray(I).TrimEnd(NumbersDelimiter.ToCharArray)
+            Dim patt As String() = Split(SplitArray(I), NumbersDelimiter)
             maxatrybutow = Math.Max(maxatrybutow, patt.Length)
 
         Next
@@ -380,7 +379,7 @@ Public Class DataRoutines
         ReDim b(SplitArray.Length - 1, maxatrybutow - 1)
         For I As Integer = 0 To SplitArray.Length - 1
             j = 0
-            Dim patt() As String = Split(SplitArray(I), ",")
+            Dim patt() As String = Split(SplitArray(I), NumbersDelimiter)
             For a As Integer = 0 To maxatrybutow - 1
                 b(I, a) = patt(a)
             Next

@@ -43,11 +43,14 @@ Public Class DataRoutinesTests
         Assert.Equal("1 20 255", line)
         Assert.Equal(New Byte() {1, 20, 255}, DataRoutines.ConvertStringToByteArray(line, " "))
         Assert.Equal("'1''2''3'", DataRoutines.ConvertByteArrayToNumbersString(New Byte() {1, 2, 3}, "'", EncloseNumber:=True))
+        Assert.Equal(New Byte() {1, 2, 3}, DataRoutines.ConvertStringToByteArray("'1''2''3'", "'"))
         Assert.Equal("2 3 4", DataRoutines.ConvertByteArrayToNumbersString(New Byte() {1, 2, 3, 4, 5}, SkadStart:=1, Dlugosc:=3))
 
         Dim grid As String = DataRoutines.Convert2DimmByteArrayToNumbersString(New Byte(,) {{1, 2}, {3, 4}}, ",")
         Assert.Equal("1,2,:3,4,:", grid)
         Assert.Equal(New Byte(,) {{1, 2}, {3, 4}}, DataRoutines.ConvertStringTo2DimByteArray(grid, ",", ":"))
+        grid = DataRoutines.Convert2DimmByteArrayToNumbersString(New Byte(,) {{1, 2}, {3, 4}})
+        Assert.Equal(New Byte(,) {{1, 2}, {3, 4}}, DataRoutines.ConvertStringTo2DimByteArray(grid, " ", ":"))
     End Sub
 
     <Fact>
