@@ -137,20 +137,20 @@ Public Class Ini
 			Return Nothing
 		End If
 		Dim str As String = ""
-		' The API separates entries with null characters. Each null except the last becomes '#',
-		' so a '#' inside an entry also splits it.
+		' The API separates entries with null characters. Each null except the last becomes a line
+		' feed, which no entry of an INI file can hold.
 		For i As Integer = 0 To lngRetVal - 1
 			If chrReturnedProfileSection(i) <> ControlChars.NullChar Then
 				str = str & chrReturnedProfileSection(i)
 			Else
 				If i <> lngRetVal - 1 Then
-					str = str & "#"
+					str = str & vbLf
 				End If
 			End If
 		Next
 		Dim sc As StringCollection = New StringCollection()
-		str = Replace(str, section, "")
-		Dim StringsAray As String() = System.Text.RegularExpressions.Regex.Split(str, "#")
+		str = Replace(str, "[" & section & "]", "")
+		Dim StringsAray As String() = System.Text.RegularExpressions.Regex.Split(str, vbLf)
 		For i As Integer = 0 To StringsAray.Length - 1
 			str = StringsAray(i)
             ' Only the text after the first '=' is kept. For example, "Name=Bob" becomes "Bob",
@@ -179,13 +179,13 @@ Public Class Ini
 				str = str & chrReturnedProfileSection(i)
 			Else
 				If i <> lngRetVal - 1 Then
-					str = str & "#"
+					str = str & vbLf
 				End If
 			End If
 		Next
 		Dim sc As StringCollection = New StringCollection()
-		str = Replace(str, section, "")
-        Dim StringsAray As String() = System.Text.RegularExpressions.Regex.Split(str, "#")
+		str = Replace(str, "[" & section & "]", "")
+        Dim StringsAray As String() = System.Text.RegularExpressions.Regex.Split(str, vbLf)
         Return StringsAray
     End Function
 

@@ -18,6 +18,9 @@ Public Class IniTests
             Assert.Equal({"1", "2"}, Ini.GetINISection("List"))
             Ini.WriteINISectionCustom("List", {"c=Zażółć gęślą jaźń"})
             Assert.Equal({"c=Zażółć gęślą jaźń"}, Ini.GetINISectionCustom("List"))
+            Ini.WriteINISectionCustom("Color", {"ColorDepth=32", "Tint=#color red"})
+            Assert.Equal({"ColorDepth=32", "Tint=#color red"}, Ini.GetINISectionCustom("Color"))
+            Assert.Equal({"32", "#color red"}, Ini.GetINISection("Color"))
             Assert.Equal("Alice", Ini.GetStrValue("Main", "Name"))
         Finally
             File.Delete(iniFile)
