@@ -109,7 +109,7 @@ Public Class Reg
     ''' </summary>
     Private Declare Function RegEnumKey Lib "advapi32.dll" Alias "RegEnumKeyA" (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpName As String, ByVal cbName As Integer) As Integer
     Private Declare Function RegEnumValue Lib "advapi32.dll" Alias "RegEnumValueA" (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpValueName As String, ByRef lpcbValueName As Integer, ByVal lpReserved As Integer, ByVal lpType As Integer, ByVal lpData As Integer, ByVal lpcbData As Integer) As Integer
-    Private Declare Function RegQueryInfoKey Lib "advapi32.dll" Alias "RegQueryInfoKeyA" (ByVal hKey As Integer, ByVal lpClass As String, ByRef lpcbClass As Integer, ByVal lpReserved As Integer, ByRef lpcSubKeys As Integer, ByRef lpcbMaxSubKeyLen As Integer, ByRef lpcbMaxClassLen As Integer, ByRef lpcValues As Integer, ByRef lpcbMaxValueNameLen As Integer, ByRef lpcbMaxValueLen As Integer, ByRef lpcbSecurityDescriptor As Integer, ByRef lpftLastWriteTime As Integer) As Integer
+    Private Declare Function RegQueryInfoKey Lib "advapi32.dll" Alias "RegQueryInfoKeyA" (ByVal hKey As Integer, ByVal lpClass As String, ByRef lpcbClass As Integer, ByVal lpReserved As Integer, ByRef lpcSubKeys As Integer, ByRef lpcbMaxSubKeyLen As Integer, ByRef lpcbMaxClassLen As Integer, ByRef lpcValues As Integer, ByRef lpcbMaxValueNameLen As Integer, ByRef lpcbMaxValueLen As Integer, ByRef lpcbSecurityDescriptor As Integer, ByRef lpftLastWriteTime As Long) As Integer
     Private Declare Function RegDeleteKey Lib "advapi32.dll" Alias "RegDeleteKeyA" (ByVal hKey As Integer, ByVal lpSubKey As String) As Integer
     Private Declare Function RegDeleteValue Lib "advapi32.dll" Alias "RegDeleteValueA" (ByVal hKey As Integer, ByVal lpValueName As String) As Integer
 
@@ -154,6 +154,7 @@ Public Class Reg
                 Newkey = Registry.Users.CreateSubKey(KeyName)
         End Select
         If Not Newkey Is Nothing Then CreateKey = True
+        Newkey.Close()
 
 
     End Function
@@ -284,7 +285,7 @@ Public Class Reg
         Dim sName As String
         Dim nameSize As Integer
         Dim junk As Integer
-        Dim t As Decimal
+        Dim t As Long
         i = 0
         ' KeyName is relative to RootKey with no preset prefix. If it cannot be opened, an empty
         ' list is returned.
@@ -346,6 +347,7 @@ Public Class Reg
             ' A missing key leaves Key as Nothing. The resulting exception is caught and
             ' DefaultValue is returned.
             GetValueOtherKeys = Key.GetValue(ValueName)
+            Key.Close()
         Catch e As Exception
             Dim expmess As String = e.Message
         End Try
@@ -403,29 +405,37 @@ Public Class Reg
         ' If the key doesn't exist or can't be opened for writing, Key is Nothing and the error is
         ' skipped. Nothing is written and no key is created, unlike SetValue.
         Key.SetValue(ValueName, Value)
+        Key.Close()
     End Sub
 
     Public Shared Function KeyExists(UsePreset As Boolean, KeyName As String, KeyType As ERegRoot) As Boolean
         On Error Resume Next
         If UsePreset Then KeyName = "SOFTWARE\Ixvonix Software\" + SoftName + "\" + KeyName
+        Dim Key As RegistryKey
 
-        ' Any hive other than these three returns False.
+        ' Any hive other than these three returns False. The key is opened for reading only.
         If KeyType = ERegRoot.eRegRoot_HKeyCurrentUser Then
-            If Registry.CurrentUser.OpenSubKey(KeyName, True) IsNot Nothing Then
+            Key = Registry.CurrentUser.OpenSubKey(KeyName)
+            If Key IsNot Nothing Then
+                Key.Close()
                 KeyExists = True : Exit Function
             Else
                 KeyExists = False
                 Exit Function
             End If
         ElseIf KeyType = ERegRoot.eRegRoot_HKeyLocalMachine Then
-            If Registry.LocalMachine.OpenSubKey(KeyName, True) IsNot Nothing Then
+            Key = Registry.LocalMachine.OpenSubKey(KeyName)
+            If Key IsNot Nothing Then
+                Key.Close()
                 KeyExists = True : Exit Function
             Else
                 KeyExists = False
                 Exit Function
             End If
         ElseIf KeyType = ERegRoot.eRegRoot_HKeyClassesRoot Then
-            If Registry.ClassesRoot.OpenSubKey(KeyName, True) IsNot Nothing Then
+            Key = Registry.ClassesRoot.OpenSubKey(KeyName)
+            If Key IsNot Nothing Then
+                Key.Close()
                 KeyExists = True
             Else
                 KeyExists = False
@@ -449,8 +459,8 @@ Public Class Reg
         Class_Initialize_Renamed()
     End Sub
     ''' <summary>
-    ''' The function result is never assigned, so it always returns False. Errors are skipped by On
-    ''' Error Resume Next and the later steps still run.
+    ''' Returns True when every step succeeded. Errors are skipped by On Error Resume Next and the
+    ''' later steps still run, and any of them makes the result False.
     ''' </summary>
     Public Shared Function AssociateFile(Extension As String, ByRef Description As String, ByRef Icon As String) As Boolean
         On Error Resume Next
@@ -503,6 +513,7 @@ Public Class Reg
         strCommand = """" & strProgPath & """ ""%1"""
         rkClasses.SetValue("", strCommand)
         rkClasses.Close()
+        AssociateFile = (Err.Number = 0)
     End Function
 
     ''' <summary>

@@ -186,19 +186,24 @@ static int longest(char **names, int n)
 }
 
 int RegQueryInfoKeyA(unsigned int hkey, char *cls, int *clslen, int reserved, int *subkeys, int *maxsubkeylen,
-                     int *maxclasslen, int *values, int *maxvaluenamelen, int *maxvaluelen, int *securitylen, int *lastwrite)
+                     int *maxclasslen, int *values, int *maxvaluenamelen, int *maxvaluelen, int *securitylen,
+                     long long *lastwrite)
 {
     char buf[4096], **keys, **names;
     const char *folder = key_folder(hkey, buf, sizeof buf);
+    struct stat st;
     int nkeys, nvalues;
     if (!folder)
         return ERROR_INVALID_HANDLE;
     nkeys = list_names(folder, 0, &keys);
     nvalues = list_names(folder, 1, &names);
-    int *zeros[] = { clslen, maxclasslen, maxvaluelen, securitylen, lastwrite };
-    for (int i = 0; i < 5; i++)
+    int *zeros[] = { clslen, maxclasslen, maxvaluelen, securitylen };
+    for (int i = 0; i < 4; i++)
         if (zeros[i])
             *zeros[i] = 0;
+    /* A FILETIME: 100-nanosecond steps since 1601, here the key folder's last change. */
+    if (lastwrite)
+        *lastwrite = stat(folder, &st) == 0 ? (st.st_mtime + 11644473600LL) * 10000000LL : 0;
     if (subkeys)
         *subkeys = nkeys;
     if (maxsubkeylen)
