@@ -110,11 +110,12 @@ Public Class WorldLocalization
     End Function
     ''' <summary>
     ''' Returns the first specific culture whose region English name matches Kountry, ignoring case,
-    ''' or Nothing when no region matches.
+    ''' or Nothing when no region matches. For "United States", a current culture of that region
+    ''' is returned as it is.
     ''' </summary>
     Shared Function GetCurrentCountryFormat(ByVal Kountry As String) As Globalization.CultureInfo
         On Error Resume Next
-        If My.Application.Culture.EnglishName = "United States" And Kountry = "United States" Then
+        If GetCurrentCountry(My.Application.Culture) = "United States" And Kountry = "United States" Then
             GetCurrentCountryFormat = My.Application.Culture
             Exit Function
         End If
@@ -257,14 +258,14 @@ Public Class WorldLocalization
     Shared Sub SetGlobalization(ByVal Country As String)
         On Error Resume Next
         Dim Kulture As Globalization.CultureInfo = GetCurrentCountryFormat(Country)
-        ' The date format is changed below, which a read-only culture rejects, so a culture is
-        ' substituted.
+        ' The date format is changed below, which a read-only culture rejects, so a writable
+        ' culture is substituted.
         If Kulture Is Nothing Or Kulture.IsReadOnly Then
             Select Case Country
                 Case "China"
                     Kulture = New Globalization.CultureInfo("zh-HK")
                 Case Else
-                    Kulture = System.Globalization.CultureInfo.InstalledUICulture
+                    Kulture = CType(System.Globalization.CultureInfo.InstalledUICulture.Clone(), Globalization.CultureInfo)
             End Select
         Else
             ' These Canadian cultures can be matched before en-CA, so en-CA is used instead.

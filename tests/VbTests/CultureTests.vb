@@ -36,6 +36,17 @@ Public Class CultureTests
     End Sub
 
     <Fact>
+    Public Sub UnitedStatesKeepsTheCurrentUsCultureOrAWritableSubstitute()
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
+        Assert.Same(Thread.CurrentThread.CurrentCulture, WorldLocalization.GetCurrentCountryFormat("United States"))
+        ' A read-only current culture, as the system's own is, gets a culture that takes the "/" format.
+        Thread.CurrentThread.CurrentCulture = CultureInfo.ReadOnly(New CultureInfo("en-US"))
+        WorldLocalization.SetGlobalization("United States")
+        Assert.False(Options.SoftCulture.IsReadOnly)
+        Assert.Same(Options.SoftCulture, Thread.CurrentThread.CurrentCulture)
+    End Sub
+
+    <Fact>
     Public Sub CountryAndCultureRoundTrip()
         Assert.Equal("Germany", WorldLocalization.GetCurrentCountry(WorldLocalization.GetCurrentCountryFormat("germany")))
         Assert.Equal("France", WorldLocalization.GetCurrentCountry(New CultureInfo("fr-FR")))

@@ -19,6 +19,8 @@ Public Class DateStringsTests
             Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
             Assert.Equal("05/03/2024", WorldLocalization.UpdateDateZeros(New Date(2024, 3, 5)))
             Assert.True(WorldLocalization.CompareShortDatePatterns("dd.MM.yyyy", "d/M/yy"))
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("fi-FI")
+            Assert.Equal("05/03/2024", WorldLocalization.UpdateDateZeros(New Date(2024, 3, 5)))
         Finally
             Thread.CurrentThread.CurrentCulture = saved
         End Try
