@@ -143,6 +143,7 @@ Public Class SoftFunctions
 		' Both flags are reset on every call, so an answer from an earlier dialog is never
 		' reported for this one.
 		MyMessSetup.DoNotShowChecked = False 'Wymuszany domyslny
+        gr.Dispose()
         lab.Dispose()
 		MyMessSetup.Response = MessageResponsesEnum.NotAnswered 'domyslny odpowiedz na message
         ' Handlers run synchronously during this call, so Response can already be set when MyMes

@@ -65,8 +65,8 @@ Public Class SoftInterface
         'Change to fullsize
         SetWindowPos(GlbForm.Handle.ToInt32, 0, mScreen.Bounds.X, mScreen.Bounds.Y, mScreen.Bounds.Width, mScreen.Bounds.Height, SWP_HIDEWINDOW)
         ' SetWindowPos applied the bounds with SWP_HIDEWINDOW, and Show reveals the form only
-        ' after it is already sized.
-        GlbForm.Show()
+        ' after it is already sized. With MakeVisible False the form stays hidden.
+        If MakeVisible Then GlbForm.Show()
         If Not MakeVisible = False Then GlbForm.Visible = True
         'Got issue sometimes with still showing windows frame, so even if not set as system form, set top just in case
         GlbForm.TopLevel = True
@@ -119,13 +119,16 @@ Public Class SoftInterface
         'Off screen check
         If mScreen.Primary Then
             ' On the primary screen only a position at or past the right or bottom edge is pulled
-            ' back. On other screens only a position left of or above the screen is pushed in. For
-            ' example, with Left 0 and Width 1920, a saved X of 2000 becomes 0.
+            ' back. On other screens a position left of or above the screen is pushed in, and one
+            ' at or past its right or bottom edge is pulled back to its left or top. For example,
+            ' with Left 0 and Width 1920, a saved X of 2000 becomes 0.
             If mDestination.X >= mScreen.Bounds.Left + mScreen.Bounds.Width Then mDestination.X = mScreen.Bounds.Left
             If mDestination.Y >= mScreen.Bounds.Top + mScreen.Bounds.Height Then mDestination.Y = mScreen.Bounds.Top
         Else
             If mDestination.X < mScreen.Bounds.Left Then mDestination.X = mScreen.Bounds.Left
             If mDestination.Y < mScreen.Bounds.Top Then mDestination.Y = mScreen.Bounds.Top
+            If mDestination.X >= mScreen.Bounds.Left + mScreen.Bounds.Width Then mDestination.X = mScreen.Bounds.Left
+            If mDestination.Y >= mScreen.Bounds.Top + mScreen.Bounds.Height Then mDestination.Y = mScreen.Bounds.Top
         End If
 
         ' The restored size is capped to the chosen screen.
