@@ -54,7 +54,8 @@ Public Class DB
         Private Function OpenMyConnectionOnDemand(ByVal MyConnectionString As String) As String
             OpenMyConnectionOnDemand = "ok"
             Try
-                MyConnection.ConnectionString = MyConnectionString
+                ' The string can be set only on a closed connection.
+                If MyConnection.State <> ConnectionState.Open Then MyConnection.ConnectionString = MyConnectionString
 
                 ' An already open connection is kept as it is and reported as "ok".
                 If MyConnection.State = ConnectionState.Open Then
@@ -99,7 +100,7 @@ Public Class DB
                 DeleteTable = "ok"
 
             Catch ex As Exception
-                Return ex.Message()
+                DeleteTable = ex.Message()
             End Try
             MyCommand.Dispose()
         End Function
@@ -107,10 +108,10 @@ Public Class DB
         Private Function DeleteTable(ByVal TableName As String, ByVal MyConnectionString As String) As String
             Dim bOpenRes As String = "ok"
             Try
-                MyConnection.ConnectionString = MyConnectionString
-                ' The connection is opened only when Closed, but it is closed after the delete in
-                ' every case, including after an error.
+                ' The string is set and the connection opened only when Closed, but it is closed
+                ' after the delete in every case, including after an error.
                 If MyConnection.State = ConnectionState.Closed Then
+                    MyConnection.ConnectionString = MyConnectionString
                     MyConnection.Open()
                 End If
                 bOpenRes = DeleteTable(TableName, True)
@@ -243,7 +244,7 @@ Public Class DB
 
             Catch ex As Exception
                 RowsNumber = -1
-                Return ex.Message()
+                UpdateDataDB = ex.Message()
             End Try
             MyCommand.Dispose()
 
@@ -661,10 +662,9 @@ Public Class DB
 
             Finally
 
-                If MyConnection.State <> ConnectionState.Open Then
-                    ' Whatever happened above, a connection that is not open ends as "notopen", so
-                    ' an exception message never reaches the caller. The result is only ever "ok"
-                    ' or "notopen".
+                If MyConnection.State <> ConnectionState.Open And OpenMyConnection = "ok" Then
+                    ' A connection that is not open although no error was reported ends as
+                    ' "notopen"; a failed open keeps the exception's message for the caller.
                     OpenMyConnection = "notopen"
                 End If
 

@@ -3,6 +3,7 @@
 // Mono.Data.Sqlite. The connection string's Data Source names the database file, with
 // |DataDirectory| taken from AppDomain's "DataDirectory" and backslashes as folder separators.
 // Like SQL Server Compact, Open refuses a database file that is missing; an Open that fails throws.
+// As there, the connection string can be set, and Open called, only while the connection is closed.
 namespace System.Data.SqlServerCe
 {
     using System.Collections.Generic;
@@ -13,7 +14,17 @@ namespace System.Data.SqlServerCe
     {
         internal readonly SqliteConnection Sqlite = new SqliteConnection();
 
-        public string ConnectionString { get; set; }
+        private string connectionString;
+
+        public string ConnectionString
+        {
+            get { return connectionString; }
+            set
+            {
+                RefuseUnlessClosed();
+                connectionString = value;
+            }
+        }
 
         public ConnectionState State
         {
@@ -22,12 +33,21 @@ namespace System.Data.SqlServerCe
 
         public void Open()
         {
+            RefuseUnlessClosed();
             var settings = new DbConnectionStringBuilder { ConnectionString = ConnectionString };
             string file = Convert.ToString(settings["Data Source"])
                 .Replace("|DataDirectory|", Convert.ToString(AppDomain.CurrentDomain.GetData("DataDirectory")) + "\\")
                 .Replace('\\', '/');
             Sqlite.ConnectionString = new SqliteConnectionStringBuilder { DataSource = file, FailIfMissing = true }.ConnectionString;
             Sqlite.Open();
+        }
+
+        private void RefuseUnlessClosed()
+        {
+            if (State != ConnectionState.Closed)
+            {
+                throw new InvalidOperationException("The connection is " + State.ToString().ToLowerInvariant() + ".");
+            }
         }
 
         public void Close()

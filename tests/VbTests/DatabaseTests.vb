@@ -47,7 +47,9 @@ Public Class DatabaseTests
         Assert.Equal(ConnectionState.Open, DB.DBFunc.MyConnection.State)
         DB.DBFunc.CloseMyConnection()
         Assert.Equal(ConnectionState.Closed, DB.DBFunc.MyConnection.State)
-        Assert.Equal("notopen", DB.DBFunc.OpenMyConnection("Data Source=|DataDirectory|\nofile.sdf"))
+        Dim missing As String = "Data Source=|DataDirectory|\nofile.sdf"
+        Dim refused As Exception = Record.Exception(Sub() Call New SqlCeConnection With {.ConnectionString = missing}.Open())
+        Assert.Equal(refused.Message, DB.DBFunc.OpenMyConnection(missing))
         Assert.False(File.Exists(Path.Combine(Folder, "nofile.sdf")))
     End Sub
 
