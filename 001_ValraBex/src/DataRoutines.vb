@@ -51,12 +51,12 @@ Public Class DataRoutines
         On Error Resume Next
         'zwraca zawartosc pomiedzy zdefiniowanymi wyrazeniami: ParseEntry i EndEntry
         Tempstring = String.Empty
-        AA = InStr(StrToSearch, ParseEntry, CompareMethod.Text)
-        If AA = 0 Then Return ""
+        MarkerPos = InStr(StrToSearch, ParseEntry, CompareMethod.Text)
+        If MarkerPos = 0 Then Return ""
         ' The search starts after ParseEntry so the end marker cannot overlap it. For example,
         ' "key=val;" gives Mid(s,5,8-1-4), which is "val".
-        Xfa = InStr((AA + ParseEntry.Length), StrToSearch, EndEntry, 1)
-        Tempstring = Mid(StrToSearch, AA + ParseEntry.Length, Xfa - AA - ParseEntry.Length)
+        EndMarkerPos = InStr((MarkerPos + ParseEntry.Length), StrToSearch, EndEntry, 1)
+        Tempstring = Mid(StrToSearch, MarkerPos + ParseEntry.Length, EndMarkerPos - MarkerPos - ParseEntry.Length)
         Tempstring = Tempstring.Replace(Chr(34), String.Empty)
         Tempstring = Tempstring.Trim
         Return Tempstring
@@ -70,21 +70,21 @@ Public Class DataRoutines
     Public Shared Function BetweenCharsAsFound(ByRef StrToSearch As String, ByRef ParseEntry As String,
                                       ByRef EndEntry As String) As String
         'zwraca zawartosc pomiedzy zdefiniowanymi wyrazeniami: ParseEntry i EndEntry
-        Dim Xfa As Integer, Zxczxc As Integer
+        Dim StartPos As Integer, EndPos As Integer
         Dim Strr As String = String.Empty
-        Xfa = InStr(StrToSearch, ParseEntry, CompareMethod.Text)
-        Zxczxc = InStr(StrToSearch, EndEntry, CompareMethod.Text)
-        If Xfa > 0 Then
+        StartPos = InStr(StrToSearch, ParseEntry, CompareMethod.Text)
+        EndPos = InStr(StrToSearch, EndEntry, CompareMethod.Text)
+        If StartPos > 0 Then
             ' This turns the 1-based match into the 0-based index of the first character after
             ' ParseEntry. For example, "key=val;" with "key=" gives 4.
-            Xfa = Xfa + ParseEntry.Length - 1
+            StartPos = StartPos + ParseEntry.Length - 1
         End If
-        If Zxczxc = 0 Then
-            Zxczxc = StrToSearch.Length - Xfa
+        If EndPos = 0 Then
+            EndPos = StrToSearch.Length - StartPos
         Else
-            Zxczxc = Zxczxc - 1 - Xfa
+            EndPos = EndPos - 1 - StartPos
         End If
-        Strr = StrToSearch.Substring(Xfa, Zxczxc)
+        Strr = StrToSearch.Substring(StartPos, EndPos)
         Strr = Strr.Replace(Chr(34), String.Empty)
         Strr = Strr.Trim
         Return Strr
@@ -106,9 +106,9 @@ Public Class DataRoutines
         If EntrySkad = "" Then
             EndPos = InStr(1, StrToSearch, ChrW(34), 1)
         Else
-            AA = InStr(StrToSearch, EntrySkad, CompareMethod.Text)
-            If (AA = 0) Then Return ""
-            StartPos = InStr(AA + EntrySkad.Length, StrToSearch, ChrW(34), 1)
+            MarkerPos = InStr(StrToSearch, EntrySkad, CompareMethod.Text)
+            If (MarkerPos = 0) Then Return ""
+            StartPos = InStr(MarkerPos + EntrySkad.Length, StrToSearch, ChrW(34), 1)
             EndPos = InStr(StartPos + 1, StrToSearch, ChrW(34), 1)
         End If
         Tempstring = Mid(StrToSearch, StartPos, EndPos - StartPos)
@@ -136,7 +136,7 @@ Public Class DataRoutines
 
     Public Shared Function FindDateInString(ByVal StrToFindIn As String) As String
         On Error Resume Next
-        Dim DataStulebi As String
+        Dim DatCandidate As String
         Dim DatCorrect As String
         Dim pCharDateSeparator As String
         Dim StringPolozeniePierwsze, StringPolozenieDrugie As Integer
@@ -173,7 +173,7 @@ Public Class DataRoutines
         End If
         StringPolozeniePierwsze = InStr(StrToFindIn, pCharDateSeparator, CompareMethod.Text)
         StringPolozenieDrugie = InStr(StringPolozeniePierwsze + 1, StrToFindIn, pCharDateSeparator, CompareMethod.Text)
-        DataStulebi = ""
+        DatCandidate = ""
         sD_Part1 = "" : sD_Part2 = "" : sD_Part3 = ""
         ' The first letter of each part of the culture's ShortDatePattern decides whether a piece
         ' of the input is read as day, month or year. For example, with "/" and "dd/MM/yyyy",
@@ -201,11 +201,11 @@ Public Class DataRoutines
             Case "d" : sD_Part3 = Left(oldSplitArray(2), 2) : If Integer.Parse(sD_Part3) = 0 Then sD_Part3 = Left(oldSplitArray(2), 1)
             Case "y" : sD_Part3 = Left(oldSplitArray(2), 4) : If Integer.Parse(sD_Part3) = 0 Then sD_Part3 = Right(oldSplitArray(2), 2)
         End Select
-        DataStulebi = sD_Part1 & pCharDateSeparator & sD_Part2 & pCharDateSeparator & sD_Part3
+        DatCandidate = sD_Part1 & pCharDateSeparator & sD_Part2 & pCharDateSeparator & sD_Part3
         ' The rebuilt text is returned only if IsDate accepts it under the current culture.
         ' Otherwise the result is "".
-        If IsDate(DataStulebi) Then
-            DatCorrect = DataStulebi
+        If IsDate(DatCandidate) Then
+            DatCorrect = DatCandidate
         End If
         Return DatCorrect
     End Function
@@ -496,9 +496,9 @@ Public Class DataRoutines
             If Not dicik.Contains(Numy(I)) Then
                 dicik.Add(Numy(I), 1)
             Else
-                Dim QW As Integer = dicik.Item(Numy(I))
-                QW += 1
-                dicik.Item(Numy(I)) = QW
+                Dim Count As Integer = dicik.Item(Numy(I))
+                Count += 1
+                dicik.Item(Numy(I)) = Count
             End If
         Next
         Return dicik

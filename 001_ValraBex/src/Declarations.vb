@@ -8,5 +8,5 @@ Option Strict Off
 ''' </summary>
 Module Declarations
     Public Tempstring As String
-    Public AA, Xfa As Integer
+    Public MarkerPos, EndMarkerPos As Integer
 End Module
