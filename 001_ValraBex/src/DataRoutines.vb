@@ -55,7 +55,7 @@ Public Class DataRoutines
         If MarkerPos = 0 Then Return ""
         ' The search starts after ParseEntry so the end marker cannot overlap it. For example,
         ' "key=val;" gives Mid(s,5,8-1-4), which is "val".
-        EndMarkerPos = InStr((MarkerPos + ParseEntry.Length), StrToSearch, EndEntry, 1)
+        EndMarkerPos = InStr((MarkerPos + ParseEntry.Length), StrToSearch, EndEntry, CompareMethod.Text)
         Tempstring = Mid(StrToSearch, MarkerPos + ParseEntry.Length, EndMarkerPos - MarkerPos - ParseEntry.Length)
         Tempstring = Tempstring.Replace(Chr(34), String.Empty)
         Tempstring = Tempstring.Trim
@@ -104,12 +104,12 @@ Public Class DataRoutines
         StartPos = 1
         EndPos = 0
         If EntrySkad = "" Then
-            EndPos = InStr(1, StrToSearch, ChrW(34), 1)
+            EndPos = InStr(1, StrToSearch, ChrW(34), CompareMethod.Text)
         Else
             MarkerPos = InStr(StrToSearch, EntrySkad, CompareMethod.Text)
             If (MarkerPos = 0) Then Return ""
-            StartPos = InStr(MarkerPos + EntrySkad.Length, StrToSearch, ChrW(34), 1)
-            EndPos = InStr(StartPos + 1, StrToSearch, ChrW(34), 1)
+            StartPos = InStr(MarkerPos + EntrySkad.Length, StrToSearch, ChrW(34), CompareMethod.Text)
+            EndPos = InStr(StartPos + 1, StrToSearch, ChrW(34), CompareMethod.Text)
         End If
         Tempstring = Mid(StrToSearch, StartPos, EndPos - StartPos)
         Tempstring = Tempstring.Replace(Chr(34), String.Empty)

@@ -63,7 +63,7 @@ Public Class SoftInterface
             End If
         End If
         'Change to fullsize
-        SetWindowPos(GlbForm.Handle.ToInt32, 0, mScreen.Bounds.X, mScreen.Bounds.Y, mScreen.Bounds.Width, mScreen.Bounds.Height, SWP_HIDEWINDOW)
+        SetWindowPos(GlbForm.Handle.ToInt32, hWnd_TOP, mScreen.Bounds.X, mScreen.Bounds.Y, mScreen.Bounds.Width, mScreen.Bounds.Height, SWP_HIDEWINDOW)
         ' SetWindowPos applied the bounds with SWP_HIDEWINDOW, and Show reveals the form only
         ' after it is already sized. With MakeVisible False the form stays hidden.
         If MakeVisible Then GlbForm.Show()
@@ -79,7 +79,7 @@ Public Class SoftInterface
         ' The target is whichever screen currently holds this form.
         Dim MyScreen As Screen = Screen.FromHandle(GlbForm.Handle)
         'Change to fullsize
-        SetWindowPos(GlbForm.Handle.ToInt32, 0, MyScreen.Bounds.X, MyScreen.Bounds.Y, MyScreen.Bounds.Width, MyScreen.Bounds.Height, SWP_HIDEWINDOW)
+        SetWindowPos(GlbForm.Handle.ToInt32, hWnd_TOP, MyScreen.Bounds.X, MyScreen.Bounds.Y, MyScreen.Bounds.Width, MyScreen.Bounds.Height, SWP_HIDEWINDOW)
         GlbForm.Show()
         GlbForm.Visible = True
         'Got issue sometimes with still showing windows frame, so even if not set as system form, set top just in case
