@@ -139,7 +139,6 @@ Public Class DataRoutines
         Dim DatCandidate As String
         Dim DatCorrect As String
         Dim pCharDateSeparator As String
-        Dim StringPolozeniePierwsze, StringPolozenieDrugie As Integer
         Dim SplitArray() As String
         Dim oldSplitArray() As String
         Dim a As Integer
@@ -171,8 +170,6 @@ Public Class DataRoutines
             Next
             Return DatCorrect
         End If
-        StringPolozeniePierwsze = InStr(StrToFindIn, pCharDateSeparator, CompareMethod.Text)
-        StringPolozenieDrugie = InStr(StringPolozeniePierwsze + 1, StrToFindIn, pCharDateSeparator, CompareMethod.Text)
         DatCandidate = ""
         sD_Part1 = "" : sD_Part2 = "" : sD_Part3 = ""
         ' The first letter of each part of the culture's ShortDatePattern decides whether a piece
@@ -354,7 +351,7 @@ Public Class DataRoutines
     ''' </summary>
     Public Shared Function ConvertStringTo2DimByteArray(ByVal Numery As String, ByVal NumbersDelimiter As String, ByVal PicksDelimiter As String) As Byte(,)
         On Error Resume Next
-        Dim maxatrybutow, j As Integer
+        Dim maxatrybutow As Integer
         Dim SplitArray() As String
         Dim b(,) As Byte
         ' These trims remove the trailing ":" and the delimiters that the 2D writer leaves at row
@@ -378,7 +375,6 @@ Public Class DataRoutines
         ' 0.
         ReDim b(SplitArray.Length - 1, maxatrybutow - 1)
         For I As Integer = 0 To SplitArray.Length - 1
-            j = 0
             Dim patt() As String = Split(SplitArray(I), NumbersDelimiter)
             For a As Integer = 0 To maxatrybutow - 1
                 b(I, a) = patt(a)

@@ -1,6 +1,5 @@
 Option Compare Text
 
-Imports System.Collections.Specialized
 Imports System.Runtime.InteropServices
 ''' <summary>
 ''' All members share one current file path, so every read or write goes to whichever file
@@ -148,7 +147,6 @@ Public Class Ini
 				End If
 			End If
 		Next
-		Dim sc As StringCollection = New StringCollection()
 		str = Replace(str, "[" & section & "]", "")
 		Dim StringsAray As String() = System.Text.RegularExpressions.Regex.Split(str, vbLf)
 		For i As Integer = 0 To StringsAray.Length - 1
@@ -183,7 +181,6 @@ Public Class Ini
 				End If
 			End If
 		Next
-		Dim sc As StringCollection = New StringCollection()
 		str = Replace(str, "[" & section & "]", "")
         Dim StringsAray As String() = System.Text.RegularExpressions.Regex.Split(str, vbLf)
         Return StringsAray

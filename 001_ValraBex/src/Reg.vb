@@ -349,7 +349,6 @@ Public Class Reg
             GetValueOtherKeys = Key.GetValue(ValueName)
             Key.Close()
         Catch e As Exception
-            Dim expmess As String = e.Message
         End Try
         If GetValueOtherKeys Is Nothing Then GetValueOtherKeys = DefaultValue
 

@@ -75,7 +75,7 @@ Public Class SoftFunctions
 		InputDialogSet.Prompt = Prompt
 		InputDialogSet.UserAnswer = TipAnswer
 		InputDialogSet.PassChars = PassChars
-        Helper.RaiseMyEvent(Helper.Messkeys.General, Helper.ConnectionTypes.Data, 0, 0, 0, "", "", "", "myinput", CObj(OwnerForm), CInt(0))
+        Helper.RaiseMyEvent(Helper.Messkeys.General, Helper.ConnectionTypes.Data, 0, 0, 0, "", "", "", "myinput", CObj(OwnerForm), 0)
     End Sub
 
 

@@ -119,10 +119,8 @@ Public Class WorldLocalization
             GetCurrentCountryFormat = My.Application.Culture
             Exit Function
         End If
-        Dim Types() As CultureTypes = {CultureTypes.NeutralCultures, CultureTypes.SpecificCultures, CultureTypes.InstalledWin32Cultures, CultureTypes.UserCustomCulture, CultureTypes.ReplacementCultures, CultureTypes.AllCultures}
-        Dim lFoundCulture, lReturnHandle As System.Globalization.CultureInfo
+        Dim lFoundCulture As System.Globalization.CultureInfo
         Dim lRI As RegionInfo
-        Dim lItem As Integer
         Dim lCultures() As CultureInfo
         ' Only specific cultures are enumerated because a RegionInfo cannot be built from a
         ' neutral culture.
@@ -135,7 +133,7 @@ Public Class WorldLocalization
                 Return lFoundCulture
             End If
         Next
-        GetCurrentCountryFormat = lReturnHandle
+        GetCurrentCountryFormat = Nothing
     End Function
     ''' <summary>
     ''' A neutral culture or Nothing makes the RegionInfo constructor fail, and the function then
@@ -293,8 +291,6 @@ Public Class WorldLocalization
     Shared Sub SetSoftwareCulture(ByVal Language As String)
         On Error Resume Next
         Helper.MyLang = Language
-        Dim lFont As String = ""
-
         Select Case Helper.MyLang
             Case "English"
                 SetGlobalization("United States")
