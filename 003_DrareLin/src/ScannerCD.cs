@@ -3,12 +3,9 @@
 namespace DrareLin
 {
     using Freedb;
-    using Microsoft.VisualBasic.CompilerServices;
     using System.ComponentModel;
-    using System.Drawing.Imaging;
     using System.Runtime.CompilerServices;
 
-    [OptionText]
     public partial class ScannerCD
     {
         /// <summary>
